@@ -8,6 +8,7 @@ Imports Telerik.Web.UI
 Namespace ASP
     Public Class admin_activeusers_aspx
         Inherits Global.admin_activeusers
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/admin/activeusers.aspx"
