@@ -50,8 +50,9 @@ Namespace System.Data.OleDb
             Dim commandText As New Text.StringBuilder()
             For Each character As Char In Command.CommandText
                 If character = "?"c Then
-                    Command.Parameters.AddWithValue("@p" & (Command.Parameters.Count + 1), Parameters.Values(Command.Parameters.Count))
-                    commandText.Append(Command.Parameters(Command.Parameters.Count - 1).ParameterName)
+                    Dim parameterName As String = "@p" & (Command.Parameters.Count + 1)
+                    Command.Parameters.AddWithValue(parameterName, Parameters.Values(Command.Parameters.Count))
+                    commandText.Append(parameterName)
                 Else
                     commandText.Append(character)
                 End If
