@@ -17,6 +17,10 @@ Public Class ActiveUsersTests
         Me.Site = site
     End Sub
 
+    Private Function WebConfig() As XDocument
+        Return XDocument.Load(IO.Path.Combine(Site.Root, "src", "web.config"))
+    End Function
+
     Private Shared Function RedirectTarget(response As Http.HttpResponseMessage) As Uri
         Assert.Equal(HttpStatusCode.Found, response.StatusCode)
         Return New Uri(New Uri(SiteFixture.PageUrl), response.Headers.Location)
@@ -26,7 +30,7 @@ Public Class ActiveUsersTests
     Public Sub OpeningTheScreenChecksTheSessionAndTheRole()
         Dim alice As New Browser("alice")
         Assert.Equal(HttpStatusCode.OK, alice.Open().StatusCode)
-        Dim styling As String = XDocument.Load(IO.Path.Combine(Site.Root, "src", "web.config")).Descendants("add").
+        Dim styling As String = WebConfig().Descendants("add").
             First(Function(setting) setting.@key = "CSSStyling").@value
         Assert.Matches("<head[^>]*>(?s:.)*<style type=""text/css"">" & Text.RegularExpressions.Regex.Escape(styling) & "</style>(?s:.)*</head>", alice.Html)
 
@@ -95,7 +99,7 @@ Public Class ActiveUsersTests
     Public Sub FailingAuditQueryIsLoggedAndLeavesTheGridEmpty()
         Dim log As String = IO.Path.Combine(Site.Root, "src", "App_Data", "debug.log")
         Dim logLength As Long = If(IO.File.Exists(log), New IO.FileInfo(log).Length, 0)
-        Dim connectionString As String = XDocument.Load(IO.Path.Combine(Site.Root, "src", "web.config")).Descendants("connectionStrings").Elements("add").First().@connectionString
+        Dim connectionString As String = WebConfig().Descendants("connectionStrings").Elements("add").First().@connectionString
         Using connection As New SqlConnection(connectionString)
             connection.Open()
             Dim rename As New SqlCommand("ALTER TABLE [Auditing] RENAME TO [AuditingRenamed]", connection)
