@@ -106,34 +106,36 @@ Public Class admin_activeusers
             LastAccess = ""
         Next
 
-        ' An OleDb connection needs the Provider prefix in front of the shared connection string.
-        Dim myACN As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-        myACN.Open()
+        If count > 0 Then
+            ' An OleDb connection needs the Provider prefix in front of the shared connection string.
+            Using myACN As New System.Data.OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
+                myACN.Open()
 
-        ' Removes the trailing "UNION " (6 characters). For example, "...WHERE (UserID = ?) UNION
-        ' " becomes "...WHERE (UserID = ?) ". This needs count >= 1; with an empty statement,
-        ' Substring(0, -6) throws ArgumentOutOfRangeException.
-        SQLStatement = SQLStatement.Substring(0, SQLStatement.Length - 6) ' chop off the last Union statement that gets added
-        ' A single ORDER BY after the last SELECT sorts the whole UNION result.
-        SQLStatement &= "ORDER BY LastActiveSort DESC"
+                ' Removes the trailing "UNION " (6 characters). For example, "...WHERE (UserID = ?) UNION
+                ' " becomes "...WHERE (UserID = ?) ". This needs count >= 1, hence the If above: with an
+                ' empty statement, Substring(0, -6) would throw ArgumentOutOfRangeException.
+                SQLStatement = SQLStatement.Substring(0, SQLStatement.Length - 6) ' chop off the last Union statement that gets added
+                ' A single ORDER BY after the last SELECT sorts the whole UNION result.
+                SQLStatement &= "ORDER BY LastActiveSort DESC"
 
-        Dim myCMD As New System.Data.OleDb.OleDbCommand(SQLStatement, myACN)
-        For Each sqlParameter As Object In sqlParameters
-            myCMD.Parameters.AddWithValue("?", sqlParameter)
-        Next
-        Dim sdr As OleDb.OleDbDataReader = myCMD.ExecuteReader
+                Using myCMD As New System.Data.OleDb.OleDbCommand(SQLStatement, myACN)
+                    For Each sqlParameter As Object In sqlParameters
+                        myCMD.Parameters.AddWithValue("?", sqlParameter)
+                    Next
+                    Using sdr As OleDb.OleDbDataReader = myCMD.ExecuteReader
 
-        If sdr.HasRows Then
-            Do While sdr.Read()
-                ' The LastActive column is DateTime, so the DataTable converts the returned value
-                ' when the row is added.
-                dtActiveSessions.Rows.Add(sdr("UserID"), sdr("UsersName"), sdr("EmailAddress"), sdr("LastActive"))
-            Loop
+                        If sdr.HasRows Then
+                            Do While sdr.Read()
+                                ' The LastActive column is DateTime, so the DataTable converts the returned value
+                                ' when the row is added.
+                                dtActiveSessions.Rows.Add(sdr("UserID"), sdr("UsersName"), sdr("EmailAddress"), sdr("LastActive"))
+                            Loop
+                        End If
+
+                    End Using
+                End Using
+            End Using
         End If
-
-        sdr.Dispose()
-        myCMD.Dispose()
-        myACN.Dispose()
 
         RadGrid1.DataSource = dtActiveSessions
 
