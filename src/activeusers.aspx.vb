@@ -65,20 +65,20 @@ Public Class admin_activeusers
         dtActiveSessions.Columns.Add("EmailAddress")
         dtActiveSessions.Columns.Add("LastActive").DataType = GetType(DateTime)
 
-        Dim dtUsers As List(Of String)
-        dtUsers = Application("ActiveUsers")
+        Dim activeUsers As List(Of String)
+        activeUsers = Application("ActiveUsers")
 
         ' Each entry in LastActiveSessionTime is "UserID¿time": Splitter(0) is matched against the
         ' user and Splitter(1) is taken as the time.
         Const SplitChar As Char = "¿"c
 
-        For Each item As Object In dtUsers
+        For Each item As Object In activeUsers
 
-            Dim dtActiveSessionsTime As List(Of String)
-            dtActiveSessionsTime = Application("LastActiveSessionTime")
+            Dim lastActiveTimes As List(Of String)
+            lastActiveTimes = Application("LastActiveSessionTime")
 
             ' Every entry is scanned for every user, and the last matching entry wins.
-            For Each ItemLastAccess As Object In dtActiveSessionsTime
+            For Each ItemLastAccess As Object In lastActiveTimes
                 Dim Splitter() As String = ItemLastAccess.ToString.Split(SplitChar)
 
                 If Splitter(0) = item Then
@@ -140,17 +140,17 @@ Public Class admin_activeusers
         RadGrid1.DataSource = dtActiveSessions
 
         ' Change the LastActive column datetime format
-        Dim NextScheduleRunTime As Telerik.Web.UI.GridBoundColumn = CType(RadGrid1.Columns.FindByUniqueName("LastActive"), Telerik.Web.UI.GridBoundColumn)
+        Dim LastActiveColumn As Telerik.Web.UI.GridBoundColumn = CType(RadGrid1.Columns.FindByUniqueName("LastActive"), Telerik.Web.UI.GridBoundColumn)
         ' The user's own culture is preferred, otherwise the session culture is used. For en-US
         ' the format becomes "{0:M/d/yyyy h:mm:ss tt}".
         If Session("UserCultureInfo").ToString <> "" Then
             Dim culture As System.Globalization.CultureInfo = New System.Globalization.CultureInfo(Session("UserCultureInfo").ToString, False)
             Dim format As Globalization.DateTimeFormatInfo = culture.DateTimeFormat
-            NextScheduleRunTime.DataFormatString = "{0:" & format.ShortDatePattern & " " & format.LongTimePattern & "}"
+            LastActiveColumn.DataFormatString = "{0:" & format.ShortDatePattern & " " & format.LongTimePattern & "}"
         Else
             Dim culture As System.Globalization.CultureInfo = New System.Globalization.CultureInfo(Session("CultureInfo").ToString, False)
             Dim format As Globalization.DateTimeFormatInfo = culture.DateTimeFormat
-            NextScheduleRunTime.DataFormatString = "{0:" & format.ShortDatePattern & " " & format.LongTimePattern & "}"
+            LastActiveColumn.DataFormatString = "{0:" & format.ShortDatePattern & " " & format.LongTimePattern & "}"
         End If
 
     End Sub
