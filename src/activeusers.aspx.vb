@@ -59,7 +59,6 @@ Public Class admin_activeusers
 
         Dim dtActiveSessions As New DataTable
 
-        dtActiveSessions = New DataTable
         dtActiveSessions.Columns.Add("UserID")
         dtActiveSessions.Columns.Add("UsersName")
         dtActiveSessions.Columns.Add("EmailAddress")
@@ -87,7 +86,7 @@ Public Class admin_activeusers
             Next
 
             ' Users with no recorded time are left out of the query.
-            If LastAccess.ToString <> "" Then
+            If LastAccess <> "" Then
                 ' Each user adds one SELECT followed by UNION. OleDb binds "?" by position, so
                 ' parameters must be added in the order LastActive, LastActiveSort, UserID.
                 SQLStatement &= "SELECT UserID, COALESCE(FirstName, '') + ' ' + COALESCE(Surname, '') As UsersName, EmailAddress, ? As LastActive , ? As LastActiveSort "
@@ -173,7 +172,6 @@ Public Class admin_activeusers
             Dim objSqlDataSource As System.Web.UI.WebControls.SqlDataSource = New SqlDataSource
             objSqlDataSource.ConnectionString = System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString
 
-            objTempTable = New DataTable
             Dim objDataRow As DataRowView
 
             ' Determine if the user is a SecurityAdministrator, and if so, then return the recent audit events
@@ -230,16 +228,15 @@ Public Class admin_activeusers
 
             RadGrid2.DataSource = objTempTable
 
-            objTempTable = Nothing
             objSqlDataSource.Dispose()
             dvAuditing.Dispose()
 
         Catch ex As Exception
             ' On any error, RadGrid2 gets no DataSource for this request; the message and stack
             ' trace are kept in session and logged.
-            Session("ErrorCode") = ex.Message.ToString
-            Session("stacktrace") = ex.StackTrace.ToString
-            Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message.ToString & ", StackTrace = " & ex.StackTrace.ToString, "Error")
+            Session("ErrorCode") = ex.Message
+            Session("stacktrace") = ex.StackTrace
+            Common.AddDebugInfoData("General Error", "Error Code = " & ex.Message & ", StackTrace = " & ex.StackTrace, "Error")
         End Try
 
     End Sub
