@@ -368,7 +368,6 @@ Namespace ASP
 
         Public Sub BindUserId(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("UserID").ToString()), CultureInfo.CurrentCulture))
         End Sub
 
@@ -441,7 +440,6 @@ Namespace ASP
 
         Public Sub BindEmailAddress(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("EmailAddress").ToString()), CultureInfo.CurrentCulture))
             boundLiteral.SetDataBoundString(1, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("EmailAddress").ToString()), CultureInfo.CurrentCulture))
         End Sub
@@ -627,7 +625,6 @@ Namespace ASP
 
         Public Sub BindFirstName(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("FirstName").ToString()), CultureInfo.CurrentCulture))
         End Sub
 
@@ -637,7 +634,6 @@ Namespace ASP
 
         Public Sub BindSurname(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("Surname").ToString()), CultureInfo.CurrentCulture))
         End Sub
 
@@ -647,7 +643,6 @@ Namespace ASP
 
         Public Sub BindIPAddress(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("IPAddress").ToString()), CultureInfo.CurrentCulture))
         End Sub
 
@@ -657,7 +652,6 @@ Namespace ASP
 
         Public Sub BindActivity(ByVal sender As Object, ByVal e As EventArgs)
             Dim boundLiteral As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-            Dim gridContainer As GridItem = CType(boundLiteral.BindingContainer, GridItem)
             boundLiteral.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Me.Eval("Activity").ToString()), CultureInfo.CurrentCulture))
         End Sub
     End Class
