@@ -69,10 +69,10 @@ Public Class Browser
         Return Receive(Client.GetAsync(SiteFixture.PageUrl).GetAwaiter().GetResult())
     End Function
 
-    Public Function PostBack(eventTarget As String, Optional eventArgument As String = "") As HttpResponseMessage
+    Public Function PostBack(eventTarget As String) As HttpResponseMessage
         Dim fields As New Dictionary(Of String, String)(HiddenFields)
         fields("__EVENTTARGET") = eventTarget
-        fields("__EVENTARGUMENT") = eventArgument
+        fields("__EVENTARGUMENT") = ""
         Return Receive(Client.PostAsync(SiteFixture.PageUrl, New FormUrlEncodedContent(fields)).GetAwaiter().GetResult())
     End Function
 
